@@ -957,7 +957,7 @@ BackgroundWorker1_RunWorkerCompleted_Error:
 
             Dim pathName As String = System.IO.Path.GetDirectoryName(anyFileName)
 
-            SaveSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "MRUPath", pathName)
+            SaveSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "MRUReportPath", pathName)
 
             Dim result As Integer = ShellExecute(0, "Open", anyFileName, "", "", SW_SHOWNORMAL)
         End If
