@@ -254,6 +254,8 @@ ErrorHandler:
                 Else
                     lineNumber = 10
                     m_addingNewRule = False
+                    ' The dialog edits the rule in m_staleEmailRules, the list AllDone saves.
+                    m_staleEmailRule = m_staleEmailRules.Find(m_staleEmailRule.ExecutionOrder)
                     m_frmEditStaleEmailRule = New frmEditStaleEmailRule
                     m_frmEditStaleEmailRule.olNamespace = olNamespace
                     m_frmEditStaleEmailRule.staleEmailRule = m_staleEmailRule
@@ -320,6 +322,7 @@ ErrorHandler:
                             Else
                                 lineNumber = 28
                                 m_addingNewRule = False
+                                m_staleEmailRule = m_staleEmailRules.Find(m_staleEmailRule.ExecutionOrder)
                                 m_frmEditStaleEmailRule = New frmEditStaleEmailRule
                                 m_frmEditStaleEmailRule.olNamespace = olNamespace
                                 m_frmEditStaleEmailRule.staleEmailRule = m_staleEmailRule
