@@ -80,9 +80,6 @@ Namespace C1.Win.C1FlexGrid
 
     Public Class RowColEventArgs
         Inherits EventArgs
-
-        Public Property Row As Integer
-        Public Property Col As Integer
     End Class
 
     ''' <summary>
@@ -176,7 +173,7 @@ Namespace C1.Win.C1FlexGrid
             MyBase.OnColumnWidthChanged(e)
             If m_settingWidth Then Return
             FitLastCol()
-            RaiseEvent AfterResizeColumn(Me, New RowColEventArgs With {.Row = -1, .Col = e.ColumnIndex})
+            RaiseEvent AfterResizeColumn(Me, New RowColEventArgs)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -295,9 +292,6 @@ Namespace C1.Win.C1FlexGrid
             Set(value As Integer)
                 While m_grid.Items.Count > value - 1
                     m_grid.Items.RemoveAt(m_grid.Items.Count - 1)
-                End While
-                While m_grid.Items.Count < value - 1
-                    m_grid.AddItem("")
                 End While
             End Set
         End Property

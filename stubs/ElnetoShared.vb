@@ -24,10 +24,9 @@ Namespace ElnetoShared
             Return "ElnetoEngine"
         End Function
 
-        ''' <summary>The user's data folder (or, with common, the machine's), created when missing.</summary>
+        ''' <summary>The user's data folder, created when missing.</summary>
         Public Shared Function YSUtil_GetAppDataFolder(common As Boolean) As String
-            Dim folder As String = Path.Combine(Environment.GetFolderPath(If(common, Environment.SpecialFolder.CommonApplicationData,
-                                                Environment.SpecialFolder.ApplicationData)), YSUtil_GetAppTitle())
+            Dim folder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), YSUtil_GetAppTitle())
             Directory.CreateDirectory(folder)
             Return folder
         End Function

@@ -143,6 +143,7 @@ Public Class ModuleTests
             w.Module.YSShutdown()
             w.Module = Nothing
             Dim report As String = IO.File.ReadAllText(World.File("Deleted Emails Report.txt"))
+            Assert.StartsWith("Starting to process 1 rules at", report.TrimStart(ChrW(&HFEFF)))
             Assert.Contains("Rule Bob's found 1 stale emails in folder \\Mailbox\Inbox", report)
             Assert.Contains("From: Bob Carter [bob@example.com] " & vbTab & "Subject: stale", report)
             Assert.Contains("1 were deleted.", report)

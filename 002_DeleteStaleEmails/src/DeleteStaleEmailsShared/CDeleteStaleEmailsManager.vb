@@ -135,8 +135,8 @@ ErrHandler:
 
             WriteToLog("ProcessDirectives", "Starting to process " & myNewDirectives.Count & " directives")
             reportMsg = "Starting to process " & myNewDirectives.Count & " rules at " & Now()
-            WriteToDataFile(reportMsg)
             m_reportMsg = ""
+            WriteToDataFile(reportMsg)
 
             For i = 1 To myNewDirectives.Count
                 currentStep = 6
