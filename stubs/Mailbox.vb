@@ -23,7 +23,7 @@ Public Class Mailbox
     ''' <summary>The folder named Inbox in the first store.</summary>
     Public ReadOnly Property Inbox As Folder
         Get
-            Return m_folders.Find(Function(f) f.FolderPath.ToLower() = "\\" & m_stores(0).ToLower() & "\inbox")
+            Return FindFolderByPath("\\" & m_stores(0) & "\Inbox")
         End Get
     End Property
 
