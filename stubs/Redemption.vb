@@ -25,9 +25,9 @@ Namespace Redemption
             End Set
         End Property
 
-        ''' <summary>Nothing when no folder has that entry ID (in that store, when one is given).</summary>
+        ''' <summary>Raises, as MAPI does, when no folder has that entry ID (in that store, when one is given).</summary>
         Public Function GetFolderFromID(entryId As String, Optional storeId As String = "") As RDOFolder
-            Return Wrap(m_mailbox.FindFolder(entryId, storeId))
+            Return Wrap(NotFound(m_mailbox.FindFolder(entryId, storeId)))
         End Function
 
         Public Function GetFolderFromPath(path As String) As RDOFolder
@@ -43,7 +43,12 @@ Namespace Redemption
         End Function
 
         Public Function GetAddressEntryFromID(entryId As String) As RDOAddressEntry
-            Return m_mailbox.AddressBook.Find(Function(a) a.EntryID = entryId)
+            Return NotFound(m_mailbox.AddressBook.Find(Function(a) a.EntryID = entryId))
+        End Function
+
+        Private Shared Function NotFound(Of T As Class)(found As T) As T
+            If found Is Nothing Then Throw New COMException("The entry ID is not found.", &H8004010F)
+            Return found
         End Function
 
         Public ReadOnly Property AddressBook As RDOAddressBook

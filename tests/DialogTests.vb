@@ -83,9 +83,20 @@ Public Class DialogTests
                       End Sub, Sub() Click(dialog, "cmdSelectFrom"))
             Assert.Equal("Bob Carter", preselected)
             Assert.Equal("Ann Lee", Find(Of TextBox)(dialog, "txtFromEmail").Text)
+            Raise(Find(Of TextBox)(dialog, "txtFromEmail"), "OnValidated", EventArgs.Empty)
             Click(dialog, "cmdOK")
             Assert.Equal({"Ann Lee", "EX", w.Ann.Address, w.Ann.EntryID}, {rule.SenderName, rule.SenderEmailAddressType, rule.SenderAddress, rule.SenderEntryId})
             Assert.Empty(w.Inbox.Messages())
+
+            ' A sender whose address entry is gone is preselected by name.
+            preselected = Nothing
+            dialog = Open(w, w.Rule("r", w.Inbox, "Bob Carter", "", 7, "Days", "A-gone"), New List(Of MsgBoxResult))
+            Answering(Sub(picker)
+                          preselected = CType(picker, Redemption.ListPicker).List.SelectedItem
+                          Click(picker, "cmdOK")
+                      End Sub, Sub() Click(dialog, "cmdSelectFrom"))
+            Click(dialog, "cmdOK")
+            Assert.Equal({"Bob Carter", w.Bob.EntryID}, {preselected, dialog.staleEmailRule.SenderEntryId})
         End Using
     End Sub
 
@@ -100,6 +111,15 @@ Public Class DialogTests
             Raise(from, "OnValidated", EventArgs.Empty)
             Click(dialog, "cmdOK")
             Assert.Equal({"Cy Dee <cy.dee@example.com>", "SMTP", "cy.dee@example.com", ""}, {rule.SenderName, rule.SenderEmailAddressType, rule.SenderAddress, rule.SenderEntryId})
+
+            ' A pasted sender counts as typed, and any top-level domain is taken.
+            dialog = Open(w, rule, New List(Of MsgBoxResult))
+            from = Find(Of TextBox)(dialog, "txtFromEmail")
+            from.SelectAll()
+            from.Paste("dee@example.museum")
+            Raise(from, "OnValidated", EventArgs.Empty)
+            Click(dialog, "cmdOK")
+            Assert.Equal({"dee@example.museum", "dee@example.museum"}, {rule.SenderName, rule.SenderAddress})
         End Using
     End Sub
 

@@ -75,6 +75,18 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub AFolderWhoseEntryIdIsGoneIsFoundByItsPath()
+        Using w As New World
+            w.Mail(w.Old, "Bob Carter", "bob@example.com", "stale", TimeSpan.FromDays(9))
+            Dim moved As CStaleEmailRule = w.Rule("r", w.Old, "Bob Carter", "", 7, "Days")
+            moved.FolderEntryId = "F-gone"
+            World.SaveRules(moved)
+            Assert.Equal(1, Run(w))
+            Assert.Empty(w.Old.Messages())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReportWantedOffWritesNoReport()
         Using w As New World
             OneStaleMail(w, "ReportWanted", "False")

@@ -137,6 +137,8 @@ ErrorHandler:
             Buttonname = "Create Stale Email Rule"
             m_engine.YSAddButtonExplorer(Me, m_explorerButtonId, 160, Buttonname, True, explorer, "DeleteStaleEmails", "Delete Stale Emails")
 
+            ' The timer of an explorer opened earlier is stopped before it is replaced.
+            If Not m_timer Is Nothing Then m_timer.StopTimer()
             m_timer = New ElnetoTimers.COutlookTimer
             m_timer.CallerSection = "DeleteStaleEmails"
             m_timer.CallerFriendlyName = "Delete Stale Emails"

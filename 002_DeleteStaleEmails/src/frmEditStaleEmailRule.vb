@@ -53,10 +53,11 @@ Public Class frmEditStaleEmailRule
     End Property
 
     ''' <summary>
-    ''' Only typed keystrokes set this flag, so setting the text from code (on load or after an
-    ''' address book pick) never overwrites the stored sender details on validation.
+    ''' Any change of the text sets this flag, typed, pasted or deleted. Load and the address book
+    ''' pick clear it after setting the text from code, so that never overwrites the stored sender
+    ''' details on validation.
     ''' </summary>
-    Private Sub txtFromEmail_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles txtFromEmail.KeyPress
+    Private Sub txtFromEmail_TextChanged(sender As Object, e As EventArgs) Handles txtFromEmail.TextChanged
         m_userGenerated = True
     End Sub
 
@@ -118,12 +119,16 @@ eh:
             newMail = folderItems.Add
             newMail.Subject = "Test"
             If m_senderEntryId <> "" Then
+                On Error Resume Next
                 address = m_rdoSession.GetAddressEntryFromID(m_senderEntryId)
-                newRecipient = newMail.Recipients.Add(address)
-                addResults = newMail.Recipients.ResolveAll(checker)
+                On Error GoTo eh
+                If address IsNot Nothing Then
+                    newRecipient = newMail.Recipients.Add(address)
+                    addResults = newMail.Recipients.ResolveAll(checker)
+                End If
             End If
-            ' addResults starts as False, so a sender without an entry ID goes straight to the
-            ' name attempt.
+            ' addResults starts as False, so a sender without an entry ID, or whose entry is gone,
+            ' goes straight to the name attempt.
             If addResults = False Then
                 newMail.CC = m_senderName
                 addResults = newMail.Recipients.ResolveAll(checker)
@@ -185,6 +190,7 @@ eh:
                 End If
             End If
         End If
+        m_userGenerated = False
         Call SharedGlobals.WriteToLog("SelectFrom", "Leaving")
 
         newMail = Nothing
@@ -306,7 +312,7 @@ eh:
 
         ' Only the first address-shaped substring is returned, so the text around it, such as a
         ' display name, is dropped.
-        myPattern = "\b[A-Za-z0-9._%+-]+@[A-Za-z0-9.-]+\.[A-Za-z]{2,4}\b"
+        myPattern = "\b[A-Za-z0-9._%+-]+@[A-Za-z0-9.-]+\.[A-Za-z]{2,}\b"
 
         foundIt = FetchRegularExpressionMatch(freeFormText, myPattern)
 

@@ -347,12 +347,15 @@ ErrHandler:
         currentStep = 200
 
         Dim myRDOFolder As Redemption.RDOFolder
-        ' First try to get the folder using just the entry ID, using the ID method
+        ' First try to get the folder using just the entry ID, using the ID method. A lookup that
+        ' fails leaves myRDOFolder Nothing, so the next one is tried.
+        On Error Resume Next
         myRDOFolder = m_rdoSession.GetFolderFromID(myFolderDetails.EntryId)
         If (myRDOFolder Is Nothing) Then
             currentStep = 204
             myRDOFolder = m_rdoSession.GetFolderFromID(myFolderDetails.EntryId, myFolderDetails.StoreId)
         End If
+        On Error GoTo ErrHandler
 
         If (myRDOFolder Is Nothing) Then
             myRDOFolder = m_rdoSession.GetFolderFromPath(myFolderDetails.Name)

@@ -41,10 +41,10 @@ Public Module SharedGlobals
         Dim theValue As String
 
         theValue = Expression
-        ' With "&amp;" undone first, "&amp;lt;" decodes all the way to "<".
-        theValue = Replace(theValue, "&amp;", "&")
+        ' "&amp;" is undone last, so "&amp;lt;" decodes to "&lt;" as XMLEncode made it.
         theValue = Replace(theValue, "&lt;", "<")
         theValue = Replace(theValue, "&gt;", ">")
+        theValue = Replace(theValue, "&amp;", "&")
         XMLDecode = theValue
     End Function
 
