@@ -21,16 +21,16 @@ Public Class CDeleteStaleEmails
     Private m_addingNewRule As Boolean
     Private WithEvents m_frmEditStaleEmailRule As frmEditStaleEmailRule
 
-    Private Sub Class_Terminate_Renamed()
+    Private Sub Class_Terminate()
         m_engine = Nothing
     End Sub
 
     Private ReadOnly Property Key() As String Implements ElnetoInterfaceEngine.IModuleAPI.Key
 
         Get
-            ' Under Option Strict Off the integer is converted to a string. The same number is
-            ' saved as AddInId in YSStartup.
-            Key = 52
+            ' Under Option Strict Off the integer is converted to a string. YSStartup saves the
+            ' same number as AddInId.
+            Key = DeleteStaleEmailsShared.SharedGlobals.m_addInId
         End Get
     End Property
 
@@ -71,13 +71,13 @@ Public Class CDeleteStaleEmails
         ' Only the first engine passed in is kept. Later calls do not replace it.
         If m_engine Is Nothing Then m_engine = Engine
 
-        SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "AddInId", 52)
+        SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "AddInId", DeleteStaleEmailsShared.SharedGlobals.m_addInId)
 
         ' After an error the handler falls through to the end, so the result is 0 in every case.
         Return 0
 
 ErrorHandler:
-        ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, 0, "DeleteStaleEmails.Startup")
+        ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "DeleteStaleEmails.Startup")
         Err.Clear()
 
     End Function
@@ -119,9 +119,6 @@ ErrorHandler:
 
         On Error GoTo ErrorHandler
 
-        Dim Buttonname As String
-
-
         With m_engine.olApp.GetNamespace("MAPI")
             ' Giving the Redemption session Outlook's MAPIOBJECT makes it share the logged-on
             ' Outlook session instead of opening a new one.
@@ -134,8 +131,7 @@ ErrorHandler:
             ' This flag is reset to "False" each time an explorer opens.
             SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "ProcessingDirectives", "False")
 
-            Buttonname = "Create Stale Email Rule"
-            m_engine.YSAddButtonExplorer(Me, m_explorerButtonId, 160, Buttonname, True, explorer, "DeleteStaleEmails", "Delete Stale Emails")
+            m_engine.YSAddButtonExplorer(Me, m_explorerButtonId, 160, "Create Stale Email Rule", True, explorer, "DeleteStaleEmails", "Delete Stale Emails")
 
             ' The timer of an explorer opened earlier is stopped before it is replaced.
             If Not m_timer Is Nothing Then m_timer.StopTimer()
@@ -171,15 +167,9 @@ ErrorHandler:
 
     End Function
 
-    Private Function YSInspectorDeactivate(ByVal inspector As Outlook.Inspector) As Integer
-    End Function
-
     Private Function YSInspectorOpen(ByVal inspector As Microsoft.Office.Interop.Outlook.Inspector) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorOpen
 
-        Dim Buttonname As String
-
-        Buttonname = "Create Stale Email Rule"
-        m_engine.YSAddButtonInspector(Me, m_inspectorButtonId, 160, Buttonname, True, inspector, "DeleteStaleEmails", "Delete Stale Emails")
+        m_engine.YSAddButtonInspector(Me, m_inspectorButtonId, 160, "Create Stale Email Rule", True, inspector, "DeleteStaleEmails", "Delete Stale Emails")
 
     End Function
 
@@ -189,7 +179,7 @@ ErrorHandler:
     Private Function YSInspectorActivate(ByVal inspector As Microsoft.Office.Interop.Outlook.Inspector) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorActivate
     End Function
 
-    Private Function YSInspectorDeactivateImpl(ByVal inspector As Microsoft.Office.Interop.Outlook.Inspector) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorDeactivate
+    Private Function YSInspectorDeactivate(ByVal inspector As Microsoft.Office.Interop.Outlook.Inspector) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSInspectorDeactivate
     End Function
 
     Private Function YSButtonAction(ByRef buttonId As Integer, ByRef CancelDefault As Boolean) As Integer Implements ElnetoInterfaceEngine.IModuleAPI.YSButtonAction
@@ -197,7 +187,6 @@ ErrorHandler:
         On Error GoTo ErrorHandler
 
         Dim RuleManager As DeleteStaleEmailsShared.CDeleteStaleEmailsManager
-        Dim res As System.Windows.Forms.DialogResult
         Dim i As Integer
         ' lineNumber only marks the last step reached, for the error message. Its values are not
         ' source line numbers.
@@ -210,7 +199,7 @@ ErrorHandler:
         Dim currentExplorer As Outlook.Explorer
         Dim mailItem As Outlook.MailItem
         Dim olNamespace As Outlook.NameSpace
-        Dim oTest As Object
+        Dim selectedItem As Object
 
         ' If the rules file fails to load, the click does nothing and shows no message.
         If m_staleEmailRules.LoadFromXML() = True Then
@@ -274,11 +263,11 @@ ErrorHandler:
                     For i = .Count To 1 Step -1
                         lineNumber = 22
 
-                        oTest = .Item(i)
+                        selectedItem = .Item(i)
 
                         ' Items that are not mail items in the selection are skipped.
-                        If ElnetoShared.CYSUtil.OutlookTypeName(oTest) = "MailItem" Then
-                            mailItem = CType(oTest, Outlook.MailItem)
+                        If ElnetoShared.CYSUtil.OutlookTypeName(selectedItem) = "MailItem" Then
+                            mailItem = CType(selectedItem, Outlook.MailItem)
 
                             lineNumber = 24
                             m_staleEmailRule = RuleManager.RuleExistsFor(mailItem, currentFolder)
@@ -328,7 +317,7 @@ ErrorHandler:
                                 m_frmEditStaleEmailRule = New frmEditStaleEmailRule
                                 m_frmEditStaleEmailRule.olNamespace = olNamespace
                                 m_frmEditStaleEmailRule.staleEmailRule = m_staleEmailRule
-                                res = m_frmEditStaleEmailRule.ShowDialog()
+                                m_frmEditStaleEmailRule.ShowDialog()
                                 DeleteStaleEmailsShared.SharedGlobals.WriteToLog("YSButtonAction", "(ExplorerEdit) - Refreshing")
                                 ' AllDone has already dropped the list for edits too, so it is
                                 ' reloaded here before the loop goes on.
@@ -338,7 +327,7 @@ ErrorHandler:
                             End If
                             mailItem = Nothing
                         End If
-                        oTest = Nothing
+                        selectedItem = Nothing
                     Next i
                 End With
             End If
@@ -396,7 +385,7 @@ ErrorHandler:
         Exit Sub
 
 ErrorHandler:
-        ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, 0, "DeleteStaleEmails.frmEditStaleEmailRule.AllDone")
+        ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxStyle.OkOnly, "DeleteStaleEmails.frmEditStaleEmailRule.AllDone")
 
     End Sub
 
@@ -409,9 +398,9 @@ ErrorHandler:
         ' -1 means the setting is missing, which marks a first run. Only then are the defaults
         ' written and the rules file copied. If TimerGranularity already exists, the rules file is
         ' not checked at all. A non-numeric value raises an error that goes to the handler.
-        Dim t As Integer = CType(GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "TimerGranularity", "-1"), Integer)
+        Dim timerGranularity As Integer = CType(GetSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "TimerGranularity", "-1"), Integer)
 
-        If t = -1 Then
+        If timerGranularity = -1 Then
             ' A good place to setup all defaults if the key missing
             SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "TimerGranularity", "30")
             SaveSetting(ElnetoShared.CYSUtil.YSUtil_GetAppTitle(), "DeleteStaleEmails", "TimerEnabled", "True")
@@ -459,7 +448,7 @@ ErrorHandler:
         Exit Sub
 
 ErrorHandler:
-        ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred at line " & lineNumber & ".  Reason:" & Err.Description, 0, "DeleteStaleEmails." & SUBNAME)
+        ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred at line " & lineNumber & ".  Reason:" & Err.Description, MsgBoxStyle.OkOnly, "DeleteStaleEmails." & SUBNAME)
         Err.Clear()
 
     End Sub

@@ -30,7 +30,6 @@ Public Class frmEditStaleEmailRule
     ''' </summary>
     Public Property olNamespace As Outlook.NameSpace
         Set(value As Outlook.NameSpace)
-            m_olNamespace = Nothing
             m_olNamespace = value
         End Set
         Get
@@ -44,7 +43,6 @@ Public Class frmEditStaleEmailRule
     ''' </summary>
     Public Property staleEmailRule As CStaleEmailRule
         Set(value As CStaleEmailRule)
-            m_staleEmailRule = Nothing
             m_staleEmailRule = value
         End Set
         Get
@@ -92,17 +90,16 @@ eh:
     End Sub
 
     Private Sub cmdSelectFrom_Click(sender As System.Object, e As System.EventArgs) Handles cmdSelectFrom.Click
-        Dim stuff As String
+        Dim toLabel As String
         Dim address As Redemption.RDOAddressEntry
         Dim folder As Redemption.RDOFolder
         Dim folderItems As Redemption.RDOItems
         Dim newMail As Redemption.RDOMail
-        Dim newRecipient As Redemption.RDORecipient
         Dim addResults As Boolean
-        Dim extraParamList As Redemption.RDORecipients = Nothing
-        Dim readOnlyRDORecipientsList As Redemption.RDORecipient
+        Dim preselectedRecipients As Redemption.RDORecipients = Nothing
+        Dim chosenRecipient As Redemption.RDORecipient
         Dim addressBook As Redemption.RDOAddressBook
-        Dim checker As Boolean
+        Dim showResolveDialog As Boolean
         Dim chosenRecipients As Redemption.RDORecipients
         Dim ChooseMultipleNames As Boolean
         Dim iMax As Integer
@@ -113,7 +110,7 @@ eh:
 
         'Add the existing recipient in order to preselect them in the address book.
         If m_senderName <> "" Then
-            checker = False
+            showResolveDialog = False
             folder = m_rdoSession.GetDefaultFolder(Redemption.rdoDefaultFolders.olFolderInbox)
             folderItems = folder.Items
             newMail = folderItems.Add
@@ -123,25 +120,25 @@ eh:
                 address = m_rdoSession.GetAddressEntryFromID(m_senderEntryId)
                 On Error GoTo eh
                 If address IsNot Nothing Then
-                    newRecipient = newMail.Recipients.Add(address)
-                    addResults = newMail.Recipients.ResolveAll(checker)
+                    newMail.Recipients.Add(address)
+                    addResults = newMail.Recipients.ResolveAll(showResolveDialog)
                 End If
             End If
             ' addResults starts as False, so a sender without an entry ID, or whose entry is gone,
             ' goes straight to the name attempt.
             If addResults = False Then
                 newMail.CC = m_senderName
-                addResults = newMail.Recipients.ResolveAll(checker)
+                addResults = newMail.Recipients.ResolveAll(showResolveDialog)
             End If
             If addResults = False Then
                 newMail.CC = m_senderEmailAddress
-                addResults = newMail.Recipients.ResolveAll(checker)
+                addResults = newMail.Recipients.ResolveAll(showResolveDialog)
             End If
             If addResults = False Then
                 newMail.Recipients.Clear()
             End If
             ' The recipients are read before the scratch item is deleted.
-            extraParamList = newMail.Recipients
+            preselectedRecipients = newMail.Recipients
 
             newMail.Delete()
         End If
@@ -151,30 +148,27 @@ eh:
         ShowCC = True
         ' Only one name may be picked, and only the first returned recipient is used.
         iMax = 1
-        stuff = "From"
+        toLabel = "From"
         'Currently only looking at first name picked.
-        chosenRecipients = addressBook.ShowAddressBook(extraParamList, "Select Who The Email Is From:", ChooseMultipleNames, ShowCC, iMax, stuff)
+        chosenRecipients = addressBook.ShowAddressBook(preselectedRecipients, "Select Who The Email Is From:", ChooseMultipleNames, ShowCC, iMax, toLabel)
         If (chosenRecipients IsNot Nothing) Then
             Call SharedGlobals.WriteToLog("SelectFrom", "ChosenRecipients is valid")
 
-            readOnlyRDORecipientsList = Nothing
-
             If (chosenRecipients.Count >= 1) Then
                 Call SharedGlobals.WriteToLog("SelectFrom", "ChosenRecipients.Count: " & chosenRecipients.Count)
-                readOnlyRDORecipientsList = chosenRecipients.Item(1)
-                If (readOnlyRDORecipientsList IsNot Nothing) Then
+                chosenRecipient = chosenRecipients.Item(1)
+                If (chosenRecipient IsNot Nothing) Then
                     Call SharedGlobals.WriteToLog("SelectFrom", "MyRecipient is valid")
 
-                    address = Nothing
-                    address = readOnlyRDORecipientsList.AddressEntry
+                    address = chosenRecipient.AddressEntry
                     ' With no address entry the recipient's own name and address are stored as
                     ' SMTP, and the entry ID is cleared.
                     If (address Is Nothing) Then
                         Call SharedGlobals.WriteToLog("SelectFrom", "MyAddressEntry is Nothing")
 
-                        m_senderName = readOnlyRDORecipientsList.Name
+                        m_senderName = chosenRecipient.Name
                         m_senderAddressType = "SMTP"
-                        m_senderEmailAddress = readOnlyRDORecipientsList.Address
+                        m_senderEmailAddress = chosenRecipient.Address
                         m_senderEntryId = ""
 
                         txtFromEmail.Text = m_senderName
@@ -198,8 +192,8 @@ eh:
         folder = Nothing
         addressBook = Nothing
         address = Nothing
-        readOnlyRDORecipientsList = Nothing
-        extraParamList = Nothing
+        chosenRecipient = Nothing
+        preselectedRecipients = Nothing
         Exit Sub
 
 eh:
@@ -306,7 +300,6 @@ eh:
 
     Private Function ExtractEmailAddress(ByVal freeFormText As String) As String
         On Error GoTo eh
-        Dim val As String = ""
         Dim myPattern As String
         Dim foundIt As String
 
@@ -324,16 +317,15 @@ eh:
 
 eh:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "DeleteStaleEmails.ExtractEmailAddress")
-        ExtractEmailAddress = val
+        ExtractEmailAddress = ""
     End Function
 
     Private Function FetchRegularExpressionMatch(ByRef findIn As String, ByRef pattern As String) As String
         On Error GoTo eh
-        Dim val As String = ""
         Dim mR As System.Text.RegularExpressions.Regex
         Dim mc As System.Text.RegularExpressions.MatchCollection
 
-        FetchRegularExpressionMatch = val
+        FetchRegularExpressionMatch = ""
 
         ' Empty input returns "" without a message. An empty pattern shows a message and also
         ' returns "".
@@ -352,7 +344,7 @@ eh:
         Exit Function
 eh:
         YSUtil_MsgBox("Error occurred.  Reason: " & Err.Description, MsgBoxResult.Ok, "DeleteStaleEmails.FetchRegularExpressionMatch")
-        FetchRegularExpressionMatch = val
+        FetchRegularExpressionMatch = ""
 
     End Function
 End Class

@@ -110,12 +110,12 @@ ErrHandler:
         Dim percentProcessed As Double
         Dim myRDOItems As Redemption.RDOItems
         Dim myRDOFolder2 As Redemption.RDOFolder2
-        Dim plainMAPiTable As Redemption.MAPITable
+        Dim myMAPITable As Redemption.MAPITable
         Dim rsEmails As ADODB.Recordset
         Dim sql, senderNameClause As String
         Dim senderAddressClause, senderEntryIdClause As String
         Dim reportMsg As String
-        Dim senderNameSearchActive As String
+        Dim senderClauseWritten As Boolean
         Dim i As Integer
         Dim myNewDirective As CStaleEmailRule
         Dim myNewDirectives As CStaleEmailRules
@@ -176,7 +176,7 @@ ErrHandler:
                 If (myNewDirective.SenderEntryId <> "") Then
                     senderEntryIdClause = "SenderEntryId = '" & myNewDirective.SenderEntryId.Replace("'", "''") & "'"
                 End If
-                senderNameSearchActive = False
+                senderClauseWritten = False
 
 
                 ' The sender clauses are joined with OR, so a message matches if any one given
@@ -186,19 +186,19 @@ ErrHandler:
                         "WHERE ("
                 If (senderNameClause <> "") Then
                     sql &= senderNameClause
-                    senderNameSearchActive = True
+                    senderClauseWritten = True
                 End If
 
                 If (senderAddressClause <> "") Then
-                    If (senderNameSearchActive) Then
+                    If (senderClauseWritten) Then
                         sql &= " OR "
                     End If
                     sql &= senderAddressClause
-                    senderNameSearchActive = True
+                    senderClauseWritten = True
                 End If
 
                 If (senderEntryIdClause <> "") Then
-                    If (senderNameSearchActive) Then
+                    If (senderClauseWritten) Then
                         sql &= " OR "
                     End If
                     sql &= senderEntryIdClause
@@ -225,10 +225,10 @@ ErrHandler:
                     myRDOItems = myRDOFolder2.Items
 
                     currentStep = 18
-                    plainMAPiTable = myRDOItems.MAPITable
+                    myMAPITable = myRDOItems.MAPITable
 
                     currentStep = 20
-                    rsEmails = plainMAPiTable.ExecSQL(sql)
+                    rsEmails = myMAPITable.ExecSQL(sql)
 
                     currentStep = 22
                     reportMsg = "Rule " & myNewDirective.Name & " found " & rsEmails.RecordCount & " stale emails in folder " & myNewDirective.FolderPath
@@ -421,14 +421,9 @@ ErrHandler:
     ' Make a SQL argument safe by removing the wildcard (which we add automatically)
     ' and escaping the single quotes
     Private Function MakeSQLSafe(mySQLText As String) As String
-        Dim myMsg As String
-        Dim workingString As String
-
         ' For example, "O'Brien*" becomes "O''Brien". Each '*' is removed because the query adds
         ' its own % wildcards.
-        workingString = mySQLText.Replace("*", "")
-        myMsg = workingString.Replace("'", "''")
-        Return myMsg
+        Return mySQLText.Replace("*", "").Replace("'", "''")
     End Function
 
     ''' <summary>
@@ -449,13 +444,12 @@ ErrHandler:
             ' The report is written unless the ReportWanted setting has been turned off.
             reportWanted = GetSetting(YSUtil_GetAppTitle(), "DeleteStaleEmails", "ReportWanted", True)
             If (reportWanted) Then
-                Dim encoding As System.Text.Encoding = System.Text.Encoding.Default
                 Dim fileAccessor As StreamWriter
                 dataFilePath = YSUtil_GetAppDataFolder(False) & "\Deleted Emails Report.txt"
                 ' The file is opened for appending, so each run adds to the report rather than
                 ' replacing it. The buffer already ends in a line break, so WriteLine leaves a
                 ' blank line between runs.
-                fileAccessor = New StreamWriter(dataFilePath, True, encoding)
+                fileAccessor = New StreamWriter(dataFilePath, True, System.Text.Encoding.Default)
                 fileAccessor.WriteLine(m_reportMsg)
                 fileAccessor.Flush()
                 fileAccessor.Close()
@@ -507,7 +501,6 @@ ErrHandler:
         Dim currentFolderEntryId As String
         Dim currentFolderStoreId As String
         Dim senderName As String
-        Dim senderEmailType As String
         Dim senderEmailAddress As String
         Dim senderEntryId As String
         Dim myRule As CStaleEmailRule
@@ -520,7 +513,6 @@ ErrHandler:
         currentFolderEntryId = olCurrentFolder.EntryID
         currentFolderStoreId = olCurrentFolder.StoreID
         senderName = olMailItem.SenderName
-        senderEmailType = olMailItem.SenderEmailType
         senderEmailAddress = olMailItem.SenderEmailAddress
         senderEntryId = FetchSenderEntryId(olMailItem)
 

@@ -177,9 +177,6 @@ Public Class CStaleEmailRule
     ''' </summary>
     Public Function XMLText() As String
         On Error GoTo ErrHandler
-        Dim myXMLText As String
-
-        myXMLText = ""
         XMLText = ""
         XMLText = XMLText & "<Rule>" & vbCrLf
         XMLText = XMLText & "  <Enabled>" & Enabled & "</Enabled>" & vbCrLf

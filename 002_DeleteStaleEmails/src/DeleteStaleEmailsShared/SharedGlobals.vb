@@ -29,7 +29,7 @@ Public Module SharedGlobals
     Public Function XMLEncode(ByVal expression As String) As String
         Dim theValue As String
 
-        theValue = Expression
+        theValue = expression
         ' Ampersands go first; otherwise the "&" in "&lt;" and "&gt;" would be escaped again.
         theValue = Replace(theValue, "&", "&amp;")
         theValue = Replace(theValue, "<", "&lt;")
@@ -40,7 +40,7 @@ Public Module SharedGlobals
     Public Function XMLDecode(ByVal expression As String) As String
         Dim theValue As String
 
-        theValue = Expression
+        theValue = expression
         ' "&amp;" is undone last, so "&amp;lt;" decodes to "&lt;" as XMLEncode made it.
         theValue = Replace(theValue, "&lt;", "<")
         theValue = Replace(theValue, "&gt;", ">")
@@ -49,13 +49,13 @@ Public Module SharedGlobals
     End Function
 
     Public Sub WriteToLog(ByVal moduleName As String, ByVal message As String)
-        Dim m_log As New ElnetoShared.CLog
+        Dim log As New ElnetoShared.CLog
 
-        With m_log
+        With log
             ' Every entry goes under m_section, so modules are told apart only by moduleName.
             .SaveMessage(SharedGlobals.m_section, moduleName, message, False)
         End With
-        m_log = Nothing
+        log = Nothing
     End Sub
 End Module
 End Namespace
