@@ -128,7 +128,7 @@ Partial Public Class UC1 : Inherits System.Windows.Forms.UserControl : Implement
 
         ' Defaults when no setting exists: timer on, every 30 minutes, report on.
         chkTimerEnabled.Checked = CBool(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "TimerEnabled", CStr(True)))
-        txtTimerGranularity.Text = CStr(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "TimerGranularity", CStr(30)))
+        txtTimerGranularity.Text = GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "TimerGranularity", CStr(30))
         chkReportWanted.Checked = CBool(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "ReportWanted", CStr(True)))
 
         ' Cancel is enabled only while a Run Now is in progress.
@@ -175,14 +175,11 @@ SetHost_Error:
     ''' help text to the host again.
     ''' </summary>
     Public Function SendPropMessage(ByRef theMessage As String, ByRef theData As String) As String Implements ElnetoInterfaceEngine.IModulePropAPI.SendPropMessage
-        Dim outString As String
-        outString = "ok"
+        SendPropMessage = "ok"
 
         If theMessage = "ResetHelpText" Then
             m_lastHotHelp = ""
         End If
-
-        SendPropMessage = outString
     End Function
 
     ''' <summary>
@@ -260,31 +257,27 @@ UserControl_Show_Error:
             .Cols.Item(m_colName).Visible = True
             .Cols.Item(m_colName).DataType = GetType(String)
             ' Widths come from the values saved by Apply, 110 pixels each when no setting exists.
-            Dim widthName As Integer = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthName", CStr(110)))
-            .Cols.Item(m_colName).Width = widthName
+            .Cols.Item(m_colName).Width = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthName", CStr(110)))
 
             .Cols.Item(m_colEmailFrom).Caption = "Email From"
             .Cols.Item(m_colEmailFrom).Name = "EmailFrom"
             .Cols.Item(m_colEmailFrom).Visible = True
             .Cols.Item(m_colEmailFrom).DataType = GetType(String)
-            Dim widthEmailFrom As Integer = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthEmailFrom", CStr(110)))
-            .Cols.Item(m_colEmailFrom).Width = widthEmailFrom
+            .Cols.Item(m_colEmailFrom).Width = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthEmailFrom", CStr(110)))
 
             .Cols.Item(m_colStaleAfter).Caption = "Stale After"
             .Cols.Item(m_colStaleAfter).Name = "StaleAfter"
             .Cols.Item(m_colStaleAfter).Visible = True
             ' Stale After is typed Integer; the other columns hold text.
             .Cols.Item(m_colStaleAfter).DataType = GetType(Integer)
-            Dim widthStaleAfter As Integer = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthStaleAfter", CStr(110)))
-            .Cols.Item(m_colStaleAfter).Width = widthStaleAfter
+            .Cols.Item(m_colStaleAfter).Width = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthStaleAfter", CStr(110)))
 
 
             .Cols.Item(m_colStaleUnits).Caption = "Stale Units"
             .Cols.Item(m_colStaleUnits).Name = "StaleUnits"
             .Cols.Item(m_colStaleUnits).Visible = True
             .Cols.Item(m_colStaleUnits).DataType = GetType(String)
-            Dim widthStaleUnits As Integer = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthStaleUnits", CStr(110)))
-            .Cols.Item(m_colStaleUnits).Width = widthStaleUnits
+            .Cols.Item(m_colStaleUnits).Width = CInt(GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "WidthStaleUnits", CStr(110)))
 
             .Cols.Item(m_colFolder).Caption = "Folder"
             .Cols.Item(m_colFolder).Name = "Folder"
@@ -806,7 +799,7 @@ CmdRunNow_Click_Error:
             deleteStaleEmailsManager.BackgroundWorker = BackgroundWorker1
             deleteStaleEmailsManager.DoWorkEventArgs = e
             SharedGlobals.WriteToLog("DoWork", "Processing Directives")
-            Dim numberDirectives As Integer = deleteStaleEmailsManager.ProcessDirectives()
+            deleteStaleEmailsManager.ProcessDirectives()
 
             SaveSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "ProcessingDirectives", "False")
 
@@ -928,17 +921,17 @@ BackgroundWorker1_RunWorkerCompleted_Error:
         'Launch file open dialog set to the report directory
 
         Dim dialogResult As DialogResult
-        Dim anyFileName As String
+        Dim reportFileName As String
         OpenFileDialog1.Multiselect = False
 
         'Look for most recent folder
-        Dim mruDBPath As String = GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "MRUReportPath", "")
+        Dim mruReportPath As String = GetSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "MRUReportPath", "")
 
         ' Starts in the folder stored under "MRUReportPath", or else in a folder under the
         ' application data path.
-        If mruDBPath <> "" Then
+        If mruReportPath <> "" Then
             OpenFileDialog1.FileName = "Deleted Emails Report.txt"
-            OpenFileDialog1.InitialDirectory = mruDBPath
+            OpenFileDialog1.InitialDirectory = mruReportPath
         Else
             OpenFileDialog1.FileName = "Deleted Emails Report.txt"
             OpenFileDialog1.InitialDirectory = YSUtil_GetAppDataFolder(False) & "\Elneto Software"
@@ -953,13 +946,13 @@ BackgroundWorker1_RunWorkerCompleted_Error:
 
         dialogResult = OpenFileDialog1.ShowDialog
         If dialogResult = Windows.Forms.DialogResult.OK Then
-            anyFileName = OpenFileDialog1.FileName
+            reportFileName = OpenFileDialog1.FileName
 
-            Dim pathName As String = System.IO.Path.GetDirectoryName(anyFileName)
+            Dim pathName As String = System.IO.Path.GetDirectoryName(reportFileName)
 
             SaveSetting(YSUtil_GetAppTitle, "DeleteStaleEmails", "MRUReportPath", pathName)
 
-            Dim result As Integer = ShellExecute(0, "Open", anyFileName, "", "", SW_SHOWNORMAL)
+            ShellExecute(0, "Open", reportFileName, "", "", SW_SHOWNORMAL)
         End If
 
         Exit Sub
