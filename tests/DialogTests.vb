@@ -1,7 +1,7 @@
 Imports DeleteStaleEmails
 Imports DeleteStaleEmails.DeleteStaleEmailsShared
 
-''' <summary>The rule dialog's jobs E1-E4, through its buttons.</summary>
+''' <summary>The rule dialog's jobs, through its buttons.</summary>
 Public Class DialogTests
 
     Private Shared Function Open(w As World, rule As CStaleEmailRule, results As List(Of MsgBoxResult)) As frmEditStaleEmailRule
@@ -12,7 +12,7 @@ Public Class DialogTests
     End Function
 
     <Fact>
-    Public Sub E1_OkWritesTheRuleAndCancelLeavesIt()
+    Public Sub OkWritesTheRuleAndCancelLeavesIt()
         Using w As New World
             Dim rule As CStaleEmailRule = w.Rule("r", w.Old, "Bob Carter", "bob@example.com", 7, "Days", w.Bob.EntryID)
             Dim results As New List(Of MsgBoxResult)
@@ -35,7 +35,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub E1_ANonNumericAgeOrNoFolderShowsTheErrorAndStaysOpen()
+    Public Sub ANonNumericAgeOrNoFolderShowsTheErrorAndStaysOpen()
         Using w As New World
             Dim results As New List(Of MsgBoxResult)
             Dim dialog As frmEditStaleEmailRule = Open(w, w.Rule("r", w.Inbox, "Bob", "", 7, "Days"), results)
@@ -53,7 +53,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub E2_ChooseFolderPreselectsTheRulesFolder()
+    Public Sub ChooseFolderPreselectsTheRulesFolder()
         Using w As New World
             Dim rule As CStaleEmailRule = w.Rule("r", w.Old, "Bob", "", 7, "Days")
             Dim dialog As frmEditStaleEmailRule = Open(w, rule, New List(Of MsgBoxResult))
@@ -71,7 +71,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub E3_SelectSenderPreselectsTheCurrentSenderAndTakesTheChoice()
+    Public Sub SelectSenderPreselectsTheCurrentSenderAndTakesTheChoice()
         Using w As New World
             Dim rule As CStaleEmailRule = w.Rule("r", w.Inbox, "Bob Carter", "bob@example.com", 7, "Days", w.Bob.EntryID)
             Dim dialog As frmEditStaleEmailRule = Open(w, rule, New List(Of MsgBoxResult))
@@ -101,7 +101,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub E4_ATypedSenderBecomesAnSmtpSender()
+    Public Sub ATypedSenderBecomesAnSmtpSender()
         Using w As New World
             Dim rule As CStaleEmailRule = w.Rule("r", w.Inbox, "Ann Lee", w.Ann.Address, 7, "Days", w.Ann.EntryID)
             Dim dialog As frmEditStaleEmailRule = Open(w, rule, New List(Of MsgBoxResult))

@@ -3,7 +3,7 @@ Imports ElnetoInterfaceEngine
 Imports DeleteStaleEmails.DeleteStaleEmailsShared
 Imports Outlook = Microsoft.Office.Interop.Outlook
 
-''' <summary>The module's jobs M1-M7, through IModuleAPI as the engine calls it.</summary>
+''' <summary>The module's jobs, through IModuleAPI as the engine calls it.</summary>
 Public Class ModuleTests
 
     Private Shared Function EditDialog() As Form
@@ -11,7 +11,7 @@ Public Class ModuleTests
     End Function
 
     <Fact>
-    Public Sub M1_RegisterAnswersAndKeepsTheFirstEngine()
+    Public Sub RegisterAnswersAndKeepsTheFirstEngine()
         Using w As New World
             Dim m As IModuleAPI = CType(CreateObject("DeleteStaleEmails.CDeleteStaleEmails"), IModuleAPI)
             SaveSetting(World.AppTitle, "DeleteStaleEmails", "UserName", "Jo")
@@ -27,7 +27,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M2_ExplorerOpenSetsDefaultsCopiesTheMasterAndStartsTheTimer()
+    Public Sub ExplorerOpenSetsDefaultsCopiesTheMasterAndStartsTheTimer()
         Using w As New World
             SaveSetting(World.AppTitle, "DeleteStaleEmails", "ProcessingDirectives", "True")
             w.Start()
@@ -36,12 +36,12 @@ Public Class ModuleTests
             Dim button As CEngineButton = w.Engine.ButtonsOf(w.OlApp.ActiveExplorer()).Single()
             Assert.Equal("Create Stale Email Rule", button.Caption)
             Dim timer As ElnetoTimers.COutlookTimer = Member(w.Module, "m_timer")
-            Assert.Equal(30 * 60000, timer.Interval)
+            Assert.Equal(30 * ElnetoTimers.MILLISECONDSperMINUTE, timer.Interval)
         End Using
     End Sub
 
     <Fact>
-    Public Sub M2_FirstRunPointsTheMastersInboxRulesAtTheInbox_ALaterRunLeavesTheFileAlone()
+    Public Sub FirstRunPointsTheMastersInboxRulesAtTheInbox_ALaterRunLeavesTheFileAlone()
         Dim master As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "DeleteStaleEmailRules.xml")
         Dim shipped As String = IO.File.ReadAllText(master)
         Try
@@ -65,7 +65,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M3_InspectorOpenAddsTheButtonToTheMessageWindow()
+    Public Sub InspectorOpenAddsTheButtonToTheMessageWindow()
         Using w As New World
             w.Start()
             Dim inspector As New Outlook.Inspector
@@ -76,7 +76,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M4_InspectorButtonMakesARuleForTheSenderThenEditsIt()
+    Public Sub InspectorButtonMakesARuleForTheSenderThenEditsIt()
         Using w As New World
             w.Start()
             Dim inspector As New Outlook.Inspector With {.CurrentItem = w.Mail(w.Inbox, "Bob Carter", "bob@example.com", "hi", TimeSpan.FromDays(1))}
@@ -100,7 +100,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M4_CancelSavesNothing()
+    Public Sub InspectorDialogCancelSavesNothing()
         Using w As New World
             w.Start()
             w.OlApp.ActiveInspector = New Outlook.Inspector With {.CurrentItem = w.Mail(w.Inbox, "Bob Carter", "bob@example.com", "hi", TimeSpan.Zero)}
@@ -112,7 +112,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M5_ExplorerButtonOpensADialogForEachSelectedMailLastToFirst()
+    Public Sub ExplorerButtonOpensADialogForEachSelectedMailLastToFirst()
         Using w As New World
             w.Start()
             Dim ann As Outlook.MailItem = w.Mailbox.AddMail(w.Inbox, "Ann Lee", w.Ann.Address, "EX", "a", Now)
@@ -130,7 +130,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M6_TimerTickDeletesStaleMailAndReportsIt()
+    Public Sub TimerTickDeletesStaleMailAndReportsIt()
         Using w As New World
             w.Mail(w.Inbox, "Bob Carter", "bob@example.com", "stale", TimeSpan.FromDays(10))
             w.Mail(w.Inbox, "Bob Carter", "bob@example.com", "fresh", TimeSpan.FromDays(1))
@@ -152,7 +152,7 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
-    Public Sub M7_ShutdownLogsStopsTheTimerAndLetsGo()
+    Public Sub ShutdownLogsStopsTheTimerAndLetsGo()
         Using w As New World
             w.Start()
             Assert.Equal(0, w.Module.YSShutdown())

@@ -1,7 +1,7 @@
 Imports ElnetoInterfaceEngine
 Imports C1.Win.C1FlexGrid
 
-''' <summary>The property page's jobs P1-P10, through IModulePropAPI with a host, as the options dialog shows it.</summary>
+''' <summary>The property page's jobs, through IModulePropAPI with a host, as the options dialog shows it.</summary>
 Public Class PageTests
 
     Private Class Page
@@ -40,7 +40,7 @@ Public Class PageTests
     End Function
 
     <Fact>
-    Public Sub P1_OpenShowsTheRulesAndSettingsAndStartsClean()
+    Public Sub OpenShowsTheRulesAndSettingsAndStartsClean()
         Using w As New World
             For Each s As String() In {({"WidthName", "150"}), ({"TimerEnabled", "False"}), ({"TimerGranularity", "45"}), ({"ReportWanted", "False"})}
                 SaveSetting(World.AppTitle, "DeleteStaleEmails", s(0), s(1))
@@ -58,7 +58,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P2_AddSavesTheRuleOnOkAndNothingOnCancel()
+    Public Sub AddSavesTheRuleOnOkAndNothingOnCancel()
         Using w As New World
             Dim p As New Page(w)
             Click(p.View, "cmdEmailAdd")
@@ -81,7 +81,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P3_DoubleClickEditsTheSelectedRule()
+    Public Sub DoubleClickEditsTheSelectedRule()
         Using w As New World
             Dim p As Page = SaveTwoRules(w)
             p.Grid.Items(1).Selected = True
@@ -96,7 +96,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P4_DeleteRemovesTheSelectedRuleAndTurnsButtonsOffWhenNoneAreLeft()
+    Public Sub DeleteRemovesTheSelectedRuleAndTurnsButtonsOffWhenNoneAreLeft()
         Using w As New World
             Dim p As Page = SaveTwoRules(w)
             p.Grid.Items(0).Selected = True
@@ -110,7 +110,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P5_EditsMakeThePageDirtyAndApplySavesThem()
+    Public Sub EditsMakeThePageDirtyAndApplySavesThem()
         Using w As New World
             Dim p As New Page(w)
             Find(Of TextBox)(p.View, "txtTimerGranularity").Text = "15"
@@ -125,7 +125,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P6_RunNowDeletesWithProgressAndCompletes()
+    Public Sub RunNowDeletesWithProgressAndCompletes()
         Using w As New World
             w.Mail(w.Inbox, "Bob Carter", "bob@example.com", "stale", TimeSpan.FromDays(9))
             Dim p As Page = SaveTwoRules(w)
@@ -141,7 +141,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P6_CancelStopsAfterTheCurrentMessage()
+    Public Sub RunNowCancelStopsAfterTheCurrentMessage()
         Using w As New World
             For Each subject As String In {"a", "b", "c"}
                 w.Mail(w.Inbox, "Bob Carter", "bob@example.com", subject, TimeSpan.FromDays(9))
@@ -163,7 +163,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P7_ViewReportStartsInTheFolderLastUsedAndRemembersThePick()
+    Public Sub ViewReportStartsInTheFolderLastUsedAndRemembersThePick()
         Using w As New World
             Dim last As String = IO.Directory.CreateDirectory(World.File("last")).FullName
             SaveSetting(World.AppTitle, "DeleteStaleEmails", "MRUReportPath", last)
@@ -184,7 +184,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P8_HotHelpGoesToTheHostOncePerControlUntilReset()
+    Public Sub HotHelpGoesToTheHostOncePerControlUntilReset()
         Using w As New World
             Dim p As New Page(w)
             p.Host.HotHelps.Clear()
@@ -200,7 +200,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P9_EnabledTurnsThePageOffAndOnWithRunEditDeleteOffWithoutRules()
+    Public Sub EnabledTurnsThePageOffAndOnWithRunEditDeleteOffWithoutRules()
         Using w As New World
             Dim p As New Page(w)
             p.Api.Enabled = False
@@ -211,7 +211,7 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub P10_ShownAgainAfterTheModuleSavedARuleReloadsOnce()
+    Public Sub ShownAgainAfterTheModuleSavedARuleReloadsOnce()
         Using w As New World
             Dim p As New Page(w)
             World.SaveRules(w.Rule("Bob's", w.Inbox, "Bob Carter", "bob@example.com", 7, "Days"))
